@@ -309,7 +309,7 @@ Module Output
                                 ZhengYun = ZhengYun & "第6字" & "'" & YuanZi6 & "'" & "平仄不能确定。请确保第6字为仄声，如为平声，则把第5字改为仄声相救，同时确保第3字为平声，这样才符合格律。"
                         End Select
                     ElseIf PZN = "疑" Then
-                        JuXing(JuXu) = "最后一字" & "'" & YuanZiN & "'" & "是多音字或查不到该字在平水韵中的音韵，无法判断平仄和句型。"
+                        JuXing(JuXu) = "疑。最后一字" & "'" & YuanZiN & "'" & "是多音字或查不到该字在平水韵中的音韵，无法判断平仄和句型。"
                         IsYunjiaoDuoYinZi = True
                     End If
 
@@ -491,9 +491,9 @@ Module Output
                         ' Slot 11 is never filled. InStr on Nothing returns 0, so that slot never
                         ' matches.
                         For Xu = 0 To 11 '判断是否邻韵字相押
-                            ' InStr is a substring test, so a rhyme name matches any group whose
-                            ' text contains it. 九佳, 十灰 and 十三元 each appear in two groups.
-                            If InStr(ShiSanZhe(Xu), YunJiaoMing(0)) <> 0 Then
+                            ' A neighbouring rhyme is one that shares a group with YunTing, so the
+                            ' group must hold both names. 九佳, 十灰 and 十三元 each appear in two groups.
+                            If InStr(ShiSanZhe(Xu), YunJiaoMing(0)) <> 0 And InStr(ShiSanZhe(Xu), YunTing) <> 0 Then
                                 IsLinYun = True
                                 AllYunJiaoZi = AllYunJiaoZi & YunJiaoZi(0)
                                 YunJiaoStr = YunJiaoStr & "首句末字" & "'" & Microsoft.VisualBasic.Right(YJArray(0), 1) & "'，押邻韵" & YunJiaoMing(0) & "。"
