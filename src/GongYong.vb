@@ -165,7 +165,7 @@ Module GongYong
             '单字：列出每个字所在的韵和平仄
             For Each zi As String In YW.Distinct()
                 If zi = Chr(13) Then Continue For
-                DivDanZI &= "<p><a class='字'>" & zi & "</a>"
+                DivDanZI &= "<p><a class='字'>" & Replace(Replace(zi, "&", "&amp;"), "<", "&lt;") & "</a>"
                 If ZiYun(zi).Length = 0 Then
                     DivDanZI &= "在平水韵中查不到。</p>" & Chr(13)
                     Continue For

@@ -178,8 +178,9 @@ Public Class Ribbon1
                 .DockPosition = MsoCTPDockPosition.msoCTPDockPositionRight
                 .Visible = True
             End With
+            AddHandler Ctp.VisibleChanged, AddressOf CustomTaskPane_VisibleChanged
         End If
-        Uct.WebBrowser1.Navigate(DataDir & "html/aboutMe.html")
+        If Uct IsNot Nothing Then Uct.WebBrowser1.Navigate(DataDir & "html/aboutMe.html")
     End Sub
     Sub UpFontSize(ByVal control As Office.IRibbonControl)
         If Ctp IsNot Nothing Then

@@ -40,9 +40,10 @@ Module Whtml
             Else
                 a &= "<a Class='zi " & Pingze(i)
                 If DuoYin(i) > 1 Then a &= " 多"
-                ' Each character becomes a link whose href is the character itself. Its class
-                ' holds the tone mark, plus 多 when DuoYin is above 1.
-                a &= " 单字' href='" & YuanWen(i) & "'>" & YuanWen(i) & "</a>"
+                ' Each character becomes a link whose href is the character itself, with &, < and '
+                ' written as entities. Its class holds the tone mark, plus 多 when DuoYin is above 1.
+                Dim zi As String = Replace(Replace(Replace(YuanWen(i), "&", "&amp;"), "<", "&lt;"), "'", "&#39;")
+                a &= " 单字' href='" & zi & "'>" & zi & "</a>"
             End If
         Next
         BodyText &= a
@@ -88,9 +89,9 @@ Module Whtml
 
         myWriter.WriteLine(".多{font-family:simhei;font-weight:bold;}" & Chr(13))
         myWriter.WriteLine(".字{font-family:simhei;font-weight:bold;color:black;font-size:26;}" & Chr(13))
-        myWriter.WriteLine("a.link{color:none;}" & Chr(13))
-        myWriter.WriteLine("a.visted{color:none;}" & Chr(13))
-        myWriter.WriteLine("a.hover{color:none;text-decoration:line;}" & Chr(13))
+        myWriter.WriteLine("a:link{color:none;}" & Chr(13))
+        myWriter.WriteLine("a:visited{color:none;}" & Chr(13))
+        myWriter.WriteLine("a:hover{color:none;text-decoration:line;}" & Chr(13))
         myWriter.Close()
     End Sub
 

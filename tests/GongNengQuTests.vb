@@ -131,6 +131,11 @@ Public Class GongNengQuTests
             Dian(host, "btnAboutme")
             Assert.True(Ctp.Visible)
             Assert.NotNull(Uct)
+            '用窗格自己的关闭按钮关掉后，再点“打开查询”要重开
+            host.Controls.OfType(Of Panel)().SelectMany(Function(p) p.Controls.OfType(Of Panel)()).SelectMany(Function(p) p.Controls.OfType(Of Button)()).Single(Function(b) b.Text = "×").PerformClick()
+            Assert.Null(Ctp)
+            Dian(host, "btnShowInfo")
+            Assert.True(Ctp.Visible)
         Finally
             GuanBi(host)
         End Try
