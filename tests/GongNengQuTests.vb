@@ -74,8 +74,7 @@ Public Class GongNengQuTests
             Assert.False(IO.File.Exists(page))
 
             Dian(host, "btnShowInfo")
-            Dim close As Button = host.Controls.OfType(Of Panel)().SelectMany(Function(p) p.Controls.OfType(Of Panel)()).SelectMany(Function(p) p.Controls.OfType(Of Button)()).Single(Function(b) b.Text = "×")
-            close.PerformClick()
+            DianGuanBiAnNiu(host)
             Assert.Null(Ctp)
             Assert.Equal(0, ZiDian.Count + ZiDian2.Count)
             Assert.Null(XuanDing(host, "东风"))
@@ -132,7 +131,7 @@ Public Class GongNengQuTests
             Assert.True(Ctp.Visible)
             Assert.NotNull(Uct)
             '用窗格自己的关闭按钮关掉后，再点“打开查询”要重开
-            host.Controls.OfType(Of Panel)().SelectMany(Function(p) p.Controls.OfType(Of Panel)()).SelectMany(Function(p) p.Controls.OfType(Of Button)()).Single(Function(b) b.Text = "×").PerformClick()
+            DianGuanBiAnNiu(host)
             Assert.Null(Ctp)
             Dian(host, "btnShowInfo")
             Assert.True(Ctp.Visible)

@@ -16,6 +16,11 @@ Module QiDong
         CType(host.RibbonControls(id), Button).PerformClick()
     End Sub
 
+    '点窗格自己的关闭按钮
+    Sub DianGuanBiAnNiu(ByVal host As WordHost)
+        host.Controls.OfType(Of Panel)().SelectMany(Function(p) p.Controls.OfType(Of Panel)()).SelectMany(Function(p) p.Controls.OfType(Of Button)()).Single(Function(b) b.Text = "×").PerformClick()
+    End Sub
+
     Sub GuanBi(ByVal host As WordHost)
         If Ctp IsNot Nothing Then Dian(host, "btnCloseInfo")
         host.Close()
