@@ -169,7 +169,7 @@ Public NotInheritable Class ThisAddIn
 
     <DebuggerNonUserCode(),
      System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Advanced)>
-    Private Sub Caching(ByVal MemberName As String)
+    Private Sub StopCaching(ByVal MemberName As String)
         Me.DataHost.StopCaching(Me, MemberName)
     End Sub
 
