@@ -32,7 +32,6 @@ Module Whtml
     ''' </summary>
     Public Sub GetBodyText()
         Dim a As String = ""
-        Dim b As String = ""
         BodyText = "<body>" & Chr(13)
         For i = 0 To UBound(YuanWen)
             If YuanWen(i) = Chr(13) Then
